@@ -235,10 +235,10 @@ Private Sub ExitToolStripMenuItem_Click(sender As System.Object,
             End Try
         Else
             Try
-                ' Takes everything pending in one read. With nothing pending, rcvMsgs is empty,
-                ' and a reply split across two events fails the length checks below.
+                ' Takes everything pending in one read, and reads nothing when nothing is pending.
+                ' A reply split across two events fails the length checks below.
                 ReDim rcvMsgs(SerialPort1.BytesToRead - 1)
-                SerialPort1.Read(rcvMsgs, 0, rcvMsgs.GetLength(0))
+                If rcvMsgs.Length > 0 Then SerialPort1.Read(rcvMsgs, 0, rcvMsgs.GetLength(0))
                 Console.WriteLine("executeUpdater:3")
             Catch ex As Exception
                 Call setConnectStatus(False)
