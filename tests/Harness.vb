@@ -22,7 +22,9 @@ Module Harness
     End Sub
 
     Public Sub OnUi(ByVal window As Form, ByVal action As Action)
-        window.Invoke(action)
+        Dim result As IAsyncResult = window.BeginInvoke(action)
+        Assert.That(result.AsyncWaitHandle.WaitOne(10000), "The window does not answer")
+        window.EndInvoke(result)
     End Sub
 
     Public Sub WaitFor(ByVal condition As Func(Of Boolean), Optional ByVal seconds As Integer = 10)
