@@ -23,6 +23,13 @@ Public Class Form1Tests
         End Try
     End Sub
 
+    Private Sub StartWithTheSavedBoard(Optional ByVal version As String = "1.24",
+                                       Optional ByVal failingBlock As String = "")
+        board = StartBoard(version, failingBlock)
+        Settings.SetValue("Comport", BoardPort)
+        program = StartProgram()
+    End Sub
+
     <Test>
     Public Sub StartShowsThePortListAndUnconnect()
         program = StartProgram()
@@ -68,19 +75,17 @@ Public Class Form1Tests
 
     <Test>
     Public Sub EmptyPortChoiceOpensNoPort()
-        board = StartBoard()
-        Settings.SetValue("Comport", BoardPort)
-        program = StartProgram()
+        StartWithTheSavedBoard()
+        WaitFor(Function() program.ToolStripStatusLabel1.Text.StartsWith("Connect to Ver."))
         OnUi(program, Sub() program.ComboBox1.SelectedIndex = -1)
         WaitFor(Function() program.ToolStripStatusLabel1.Text = "Unconnect")
         Assert.That(program.SerialPort1.IsOpen, [Is].False)
+        Assert.That(Application.OpenForms.Count, [Is].EqualTo(1), "An error was shown")
     End Sub
 
     <Test>
     Public Sub ConnectionCheckShowsTheVersionUntilTheBoardStopsAnswering()
-        board = StartBoard()
-        Settings.SetValue("Comport", BoardPort)
-        program = StartProgram()
+        StartWithTheSavedBoard()
         WaitFor(Function() program.ToolStripStatusLabel1.Text = "Connect to Ver.1.24" AndAlso program.Button1.Enabled)
         Process.Start("kill", "-STOP " & board.Id).WaitForExit()
         WaitFor(Function() program.ToolStripStatusLabel1.Text = "Unconnect" AndAlso Not program.Button1.Enabled)
@@ -89,9 +94,7 @@ Public Class Form1Tests
     <TestCase("1.24", 224)>
     <TestCase("1.13", 32)>
     Public Sub WriteSendsTheWholeEmbeddedImage(ByVal version As String, ByVal blockSize As Integer)
-        board = StartBoard(version)
-        Settings.SetValue("Comport", BoardPort)
-        program = StartProgram()
+        StartWithTheSavedBoard(version)
         Dim received As Task(Of String) = board.StandardOutput.ReadLineAsync()
         ClickWrite(program)
         CloseMessageBox()
@@ -106,9 +109,7 @@ Public Class Form1Tests
 
     <Test>
     Public Sub FailedFlashWriteStopsTheTransfer()
-        board = StartBoard(failingBlock:="5")
-        Settings.SetValue("Comport", BoardPort)
-        program = StartProgram()
+        StartWithTheSavedBoard(failingBlock:="5")
         ClickWrite(program)
         CloseMessageBox()
         Assert.That(program.ProgressBar1.Value, [Is].LessThan(program.ProgressBar1.Maximum))
