@@ -189,6 +189,7 @@ Private Sub ExitToolStripMenuItem_Click(sender As System.Object,
         fileSize = msgData.Length
         ReDim binBuf(fStream.Length - 1)
         binBuf = msgData
+        fReader.Close()
         ' Header is 0x20, the image size, then the block count, each as 24-bit big-endian. Only
         ' the low 24 bits are carried.
         sendMsg(1) = (fileSize And &HFF0000) >> 16
@@ -250,10 +251,12 @@ Private Sub ExitToolStripMenuItem_Click(sender As System.Object,
             Case UpdaterStatus_.Idle
                 Dim txMessage(0) As Byte
                 txMessage(0) = &H10
-                If sendData(txMessage, txMessage.GetLength(0)) Then
-                    waitAckCnt = 0
-                    updaterStatus = UpdaterStatus_.WaitingAck
-                Else
+                ' The state is set before the write, so a fast reply raised on the port's thread is
+                ' handled as a version reply and not as Idle.
+                waitAckCnt = 0
+                updaterStatus = UpdaterStatus_.WaitingAck
+                If sendData(txMessage, txMessage.GetLength(0)) = False Then
+                    updaterStatus = UpdaterStatus_.Idle
                     Call setConnectStatus(False)
                 End If
                 Console.WriteLine("executeUpdater:Idle")
@@ -275,7 +278,9 @@ Private Sub ExitToolStripMenuItem_Click(sender As System.Object,
                         If (rcvMsgs(1) * 100 + rcvMsgs(2)) < 114 Then
                             UnitDataNumber = 32
                         End If
-                        Call setConnectStatus(True)
+                        ' This runs on the port's thread, so the status bar is updated on the UI
+                        ' thread.
+                        Me.BeginInvoke(New Action(Of Boolean)(AddressOf setConnectStatus), True)
                     End If
                 End If
                 ' Returns to Idle whether or not the reply was valid, so the next Timer1 tick
@@ -290,20 +295,22 @@ Private Sub ExitToolStripMenuItem_Click(sender As System.Object,
                         ' block 0.
                         Select Case rcvMsgs(rcvMsgs.Length - 1)
                             Case &H80
-                                ' sendCnt is the index of the block being sent, so it is only
-                                ' advanced after sendingData.
-                                Call sendingData()
-                                sendCnt = sendCnt + 1
                                 '試しにプログレスバーの更新
                                 Dim d As New delegate_UpdateProgressBar(AddressOf UpdateProgressBar)
                                 ' DataReceived runs off the UI thread, so the progress bar is
-                                ' updated through Invoke.
+                                ' updated through Invoke. It shows the blocks acknowledged so far.
                                 ProgressBar1.Invoke(d, unitNumber, sendCnt)
                                 '終了処理
+                                ' The transfer is finished only once the last block is acknowledged.
                                 If sendCnt = unitNumber Then
                                     MsgBox("Finished!!")
                                     updaterStatus = UpdaterStatus_.Idle
                                     ExitToolStripMenuItem.Enabled = True
+                                Else
+                                    ' sendCnt is the index of the block being sent, so it is only
+                                    ' advanced after sendingData.
+                                    Call sendingData()
+                                    sendCnt = sendCnt + 1
                                 End If
                             Case &HF0
                                 MsgBox("Err")
@@ -328,6 +335,9 @@ Private Sub ExitToolStripMenuItem_Click(sender As System.Object,
                     Console.WriteLine("executeUpdater:WaitingWriteStart")
                 Catch ex As Exception
                     Console.WriteLine("executeUpdater:5")
+                    ' A failed write ends the transfer, as an error reply does.
+                    MsgBox(ex.Message)
+                    updaterStatus = UpdaterStatus_.Idle
                     Exit Sub
                 End Try
             Case UpdaterStatus_.Finished

@@ -107,9 +107,11 @@ Public Class Form1Tests
         Assert.That(program.ProgressBar1.Value, [Is].EqualTo(program.ProgressBar1.Maximum))
     End Sub
 
-    <Test>
-    Public Sub FailedFlashWriteStopsTheTransfer()
-        StartWithTheSavedBoard(failingBlock:="5")
+    ''' <summary>Block 22 is the last of the image's 23 blocks.</summary>
+    <TestCase("5")>
+    <TestCase("22")>
+    Public Sub FailedFlashWriteStopsTheTransfer(ByVal failingBlock As String)
+        StartWithTheSavedBoard(failingBlock:=failingBlock)
         ClickWrite(program)
         CloseMessageBox()
         Assert.That(program.ProgressBar1.Value, [Is].LessThan(program.ProgressBar1.Maximum))
