@@ -442,9 +442,7 @@ Private Sub ExitToolStripMenuItem_Click(sender As System.Object,
             If updaterStatus = UpdaterStatus_.WaitingWriteStart Then
                 Button1.Enabled = False
                 ComboBox1.Enabled = False
-                Dim ratio As Double
-                ratio = CDbl(ProgressBar1.Value) / CDbl(ProgressBar1.Maximum)
-                ToolStripStatusLabel2.Text = "(" & ratio.ToString("P0") & ")"
+                ToolStripStatusLabel2.Text = "(" & (ProgressBar1.Value / ProgressBar1.Maximum).ToString("P0") & ")"
                 ExitToolStripMenuItem.Enabled = False
             Else
                 ' WRITE is enabled only after the device has answered a version query.
