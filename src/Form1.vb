@@ -177,18 +177,15 @@ Private Sub ExitToolStripMenuItem_Click(sender As System.Object,
         Dim sendMsg(6) As Byte
         Dim fStream As System.IO.Stream = Nothing
         Dim fReader As System.IO.BinaryReader = Nothing
-        Dim msgData() As Byte = {}
         sendMsg(0) = &H20
         ProgressBar1.Visible = True
         ' This returns Nothing if the name doesn't match an embedded resource, and the lines below
         ' then throw.
         fStream = System.Reflection.Assembly.GetExecutingAssembly().GetManifestResourceStream("VMXR_updater.ivt_vm1_unsigned_124.bin")
         fReader = New System.IO.BinaryReader(fStream)
-        ReDim msgData(fStream.Length - 1)
-        fReader.Read(msgData, 0, msgData.Length)
-        fileSize = msgData.Length
         ReDim binBuf(fStream.Length - 1)
-        binBuf = msgData
+        fReader.Read(binBuf, 0, binBuf.Length)
+        fileSize = binBuf.Length
         fReader.Close()
         ' Header is 0x20, the image size, then the block count, each as 24-bit big-endian. Only
         ' the low 24 bits are carried.
