@@ -293,10 +293,9 @@ Private Sub ExitToolStripMenuItem_Click(sender As System.Object,
                         Select Case rcvMsgs(rcvMsgs.Length - 1)
                             Case &H80
                                 '試しにプログレスバーの更新
-                                Dim d As New delegate_UpdateProgressBar(AddressOf UpdateProgressBar)
                                 ' DataReceived runs off the UI thread, so the progress bar is
                                 ' updated through Invoke. It shows the blocks acknowledged so far.
-                                ProgressBar1.Invoke(d, unitNumber, sendCnt)
+                                ProgressBar1.Invoke(New delegate_UpdateProgressBar(AddressOf UpdateProgressBar), unitNumber, sendCnt)
                                 '終了処理
                                 ' The transfer is finished only once the last block is acknowledged.
                                 If sendCnt = unitNumber Then
